@@ -8,6 +8,31 @@ Module Module1
     Public keythreadexit As Boolean = False
     Public wcmd As Form
 
+    ''' <summary>
+    ''' Converts every audio track of each file to "file_N.mp3" beside it. Closing the window asks
+    ''' for a stop and keeps the window open, so ShellCommande can still reach its ProgressBar and
+    ''' stop ffmpeg; the program then ends.
+    ''' </summary>
+    Sub Main(ByVal args() As String)
+        Dim trace As New RichTextBox With {.Dock = DockStyle.Fill}
+        Dim progress As New ProgressBar With {.Dock = DockStyle.Bottom}
+        wcmd = New Form With {.Text = "ConvMedia2Audio"}
+        wcmd.Controls.Add(trace)
+        wcmd.Controls.Add(progress)
+        AddHandler wcmd.FormClosing, Sub(sender As Object, e As FormClosingEventArgs)
+                                         keythreadexit = True
+                                         e.Cancel = True
+                                     End Sub
+        wcmd.Show()
+        For Each fichier As String In args
+            For Each piste As MediaInfoAudioTrack In GetAudioTracks(fichier)
+                Dim conversion As New ShellCommande With {.filename = get_ffmpeg(), .tofexec = ShellCommande.typeofexec.ffmpeg, .outmode = ShellCommande.typeofout.err, .out_form = progress, .trace_form = trace}
+                conversion.arguments = String.Format("-y -i {0} -map 0:a:{1} {2}", quote(fichier), piste.stream, quote(sans_extension(fichier) & "_" & piste.stream & ".mp3"))
+                If keythreadexit Then Return
+                conversion.run()
+            Next
+        Next
+    End Sub
 
     ''' <summary>
     ''' Searches depth-first, files before subfolders, with a case-insensitive name match. Once
