@@ -24,9 +24,10 @@ Module Module1
                                          e.Cancel = True
                                      End Sub
         wcmd.Show()
+        Dim ffmpeg As String = get_ffmpeg()
         For Each fichier As String In args
             For Each piste As MediaInfoAudioTrack In GetAudioTracks(fichier)
-                Dim conversion As New ShellCommande With {.filename = get_ffmpeg(), .tofexec = ShellCommande.typeofexec.ffmpeg, .outmode = ShellCommande.typeofout.err, .out_form = progress, .trace_form = trace}
+                Dim conversion As New ShellCommande With {.filename = ffmpeg, .tofexec = ShellCommande.typeofexec.ffmpeg, .outmode = ShellCommande.typeofout.err, .out_form = progress, .trace_form = trace}
                 conversion.arguments = String.Format("-y -i {0} -map 0:a:{1} {2}", quote(fichier), piste.stream, quote(sans_extension(fichier) & "_" & piste.stream & ".mp3"))
                 If keythreadexit Then Return
                 conversion.run()
