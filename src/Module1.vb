@@ -268,6 +268,7 @@ Module Module1
         p.Start()
         errorfinfotxt = p.StandardError.ReadToEnd()
         p.WaitForExit()
+        p.Dispose()
         p = Nothing
         liste_finfos = New List(Of String)
         ' Splits on CR only. Trim then removes the LF left at the start of each piece.
@@ -388,6 +389,7 @@ Public Class ShellCommande
 
         End Select
 
+        p.Dispose()
         p = Nothing
     End Sub
 
@@ -402,15 +404,16 @@ Public Class ShellCommande
 
             If Not String.IsNullOrEmpty(outLine.Data) Then
                 If outLine.Data.Contains("frame=") Then wtrace(outLine.Data)
-                outputBlock.Invoke(New SetTextHandler(AddressOf SetText), outLine.Data)
+                ' A ToolStripItem has no Invoke, so its ToolStrip invokes for it.
+                Dim cible = If(TypeOf outputBlock Is ToolStripItem, outputBlock.Owner, outputBlock)
+                cible.Invoke(New SetTextHandler(AddressOf SetText), outLine.Data)
 
             End If
             SyncLock accesslock
                 If endthread Then
-                    ' Kills every running process named ffmpeg, not only the one started here, and
-                    ' whatever tofexec is. It runs only when an output line arrives after the stop
-                    ' request.
-                    Dim Proc() As Process = System.Diagnostics.Process.GetProcessesByName("ffmpeg")
+                    ' Kills the process started here, whatever tofexec is. It runs only when an
+                    ' output line arrives after the stop request.
+                    Dim Proc() As Process = {CType(sendingProcess, Process)}
                     For Each p As Process In Proc
                         p.Kill()
                     Next
@@ -590,9 +593,9 @@ Public Class ShellCommande
 
         If TypeOf out_form Is Label Then outputBlock.Text = t
         If TypeOf out_form Is ToolStripStatusLabel Then outputBlock.Text = "****"
-        ' Maximum was set to 100 in run, so pourcent is scaled from a fraction.
-        If TypeOf out_form Is ToolStripProgressBar Then outputBlock.value = CInt(pourcent * 100)
-        If TypeOf out_form Is ProgressBar Then outputBlock.value = CInt(pourcent * 100)
+        ' Maximum was set to 100 in run, so pourcent is scaled from a fraction, capped at 1.
+        If TypeOf out_form Is ToolStripProgressBar Then outputBlock.value = CInt(If(pourcent < 1, pourcent, 1) * 100)
+        If TypeOf out_form Is ProgressBar Then outputBlock.value = CInt(If(pourcent < 1, pourcent, 1) * 100)
         If TypeOf out_form Is RichTextBox Then CType(outputBlock, RichTextBox).AppendText(t + ControlChars.NewLine)
 
         If Not traceblock Is Nothing Then

@@ -93,7 +93,7 @@ Public Module mediainfotools
                 ' "Bit rate : 192 kb/s" under "Audio" becomes "Audio::Débit" = "192 kb/s". Lines
                 ' before any section header get no prefix.
                 If arr.Length > 1 Then
-                    If myList.ContainsKey(IIf(curStream.Length > 0, curStream & "::", "") & arr(0).TrimStart().TrimEnd()) Then
+                    If myList.ContainsKey(IIf(curStream.Length > 0, curStream & "::", "") & If(InfoMediaKeyTrad.ContainsKey(arr(0).TrimStart().TrimEnd().ToLower()), InfoMediaKeyTrad(arr(0).TrimStart().TrimEnd().ToLower()), arr(0).TrimStart().TrimEnd())) Then
                     Else
                         ' The lookup lowercases the label because every dictionary key is
                         ' lowercase. Labels not in the dictionary keep their original text.

@@ -4,11 +4,16 @@ Public Class ShellCommandeTests
     ''' <summary>
     ''' Runs the tool with its output and trace controls on a shown form, and returns the trace.
     ''' </summary>
-    Private Shared Function Executer(ByVal outil As ShellCommande.typeofexec, ByVal sortie As Control, ByVal programme As String, ByVal arguments As String) As RichTextBox
+    Private Shared Function Executer(ByVal outil As ShellCommande.typeofexec, ByVal sortie As Object, ByVal programme As String, ByVal arguments As String) As RichTextBox
         Dim trace As New RichTextBox
         Dim fenetre As New Form
         fenetre.Controls.Add(trace)
-        fenetre.Controls.Add(sortie)
+        If TypeOf sortie Is ToolStripItem Then
+            fenetre.Controls.Add(New StatusStrip)
+            CType(fenetre.Controls(1), StatusStrip).Items.Add(sortie)
+        Else
+            fenetre.Controls.Add(sortie)
+        End If
         fenetre.Show()
         Dim commande As New ShellCommande With {.filename = programme, .arguments = arguments, .outmode = ShellCommande.typeofout.err, .tofexec = outil, .messagestr = "msg", .out_form = sortie, .trace_form = trace}
         commande.run()
@@ -46,6 +51,12 @@ Public Class ShellCommandeTests
             Executer(cas.Item1, barre, "/bin/sh", Afficher(cas.Item3))
             Assert.Equal(cas.Item2, barre.Value)
         Next
+        Dim bande As New ToolStripProgressBar
+        Executer(ShellCommande.typeofexec.eac3to, bande, "/bin/sh", Afficher("Process: 53 %"))
+        Assert.Equal(53, bande.Value)
+        Dim statut As New ToolStripStatusLabel
+        Executer(ShellCommande.typeofexec.eac3to, statut, "/bin/sh", Afficher("Process: 53 %"))
+        Assert.Equal("****", statut.Text)
     End Sub
 
     <Fact>
@@ -59,10 +70,16 @@ Public Class ShellCommandeTests
 
     <Fact>
     Public Sub StopsFfmpegOnKeythreadexit()
+        ' Another ffmpeg, started through sh so that it is found by name, outlives the stop.
+        Process.Start("/bin/sh", "-c ""ffmpeg -nostdin -loglevel quiet -re -f lavfi -i sine=duration=60 -f null -""")
+        Threading.Thread.Sleep(1000)
+        Dim autre As Process = Process.GetProcessesByName("ffmpeg").Single()
         Dim etiquette As New Label
         AddHandler etiquette.TextChanged, Sub() keythreadexit = True
         Dim chrono As Stopwatch = Stopwatch.StartNew()
         Executer(ShellCommande.typeofexec.ffmpeg, etiquette, get_ffmpeg(), "-re -f lavfi -i sine=duration=60 -f null -")
         Assert.InRange(chrono.Elapsed.TotalSeconds, 0, 30)
+        Assert.False(autre.HasExited)
+        autre.Kill()
     End Sub
 End Class
