@@ -413,10 +413,7 @@ Public Class ShellCommande
                 If endthread Then
                     ' Kills the process started here, whatever tofexec is. It runs only when an
                     ' output line arrives after the stop request.
-                    Dim Proc() As Process = {CType(sendingProcess, Process)}
-                    For Each p As Process In Proc
-                        p.Kill()
-                    Next
+                    CType(sendingProcess, Process).Kill()
                 End If
             End SyncLock
         Catch ex As Exception
