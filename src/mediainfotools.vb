@@ -7,7 +7,7 @@ Public Module mediainfotools
     Public Function getmediainfofile(ByVal source As String, ByVal parametre As String, ByVal stream As StreamKind) As String
         '-[ M E D I A I N F O ]---------------------------------------------------------------------
         Dim MI As New MediaInfo
-        Dim Ver As String = MI.Option_("Info_Version", "0.7.0.0;MediaInfoDLL_Example_MSVB;0.7.0.0")
+        MI.Option_("Info_Version", "0.7.0.0;MediaInfoDLL_Example_MSVB;0.7.0.0")
 
         getmediainfofile = ""
         MI.Open(source)
@@ -136,12 +136,11 @@ Public Module mediainfotools
     ''' </summary>
     Public Function GetVideoTracks(ByVal source As String) As List(Of MediaInfoVideoTrack)
         GetVideoTracks = Nothing
-        Dim Handle As IntPtr
         '-[ M E D I A I N F O ]---------------------------------------------------------------------
         Dim MI As New MediaInfo
-        Dim Ver As String = MI.Option_("Info_Version", "0.7.0.0;MediaInfoDLL_Example_MSVB;0.7.0.0")
+        MI.Option_("Info_Version", "0.7.0.0;MediaInfoDLL_Example_MSVB;0.7.0.0")
         '-[ I N F O ]---------------------------------------------------------------------
-        Handle = MI.Open(source)
+        MI.Open(source)
 
         If (GetVideoTracks Is Nothing) Then
             GetVideoTracks = New List(Of MediaInfoVideoTrack)
@@ -198,12 +197,11 @@ Public Module mediainfotools
     ''' </summary>
     Function GetAudioTracks(ByVal source As String) As List(Of MediaInfoAudioTrack)
         GetAudioTracks = Nothing
-        Dim Handle As IntPtr
         '-[ M E D I A I N F O ]---------------------------------------------------------------------
         Dim MI As New MediaInfo
-        Dim Ver As String = MI.Option_("Info_Version", "0.7.0.0;MediaInfoDLL_Example_MSVB;0.7.0.0")
+        MI.Option_("Info_Version", "0.7.0.0;MediaInfoDLL_Example_MSVB;0.7.0.0")
         '-[ I N F O ]---------------------------------------------------------------------
-        Handle = MI.Open(source)
+        MI.Open(source)
 
         If (GetAudioTracks Is Nothing) Then
             GetAudioTracks = New List(Of MediaInfoAudioTrack)
@@ -318,12 +316,11 @@ Public Module mediainfotools
     ''' </summary>
     Function GetTextTracks(ByVal source As String) As List(Of MediaInfoTextTrack)
         GetTextTracks = Nothing
-        Dim Handle As IntPtr
         '-[ M E D I A I N F O ]---------------------------------------------------------------------
         Dim MI As New MediaInfo
-        Dim Ver As String = MI.Option_("Info_Version", "0.7.0.0;MediaInfoDLL_Example_MSVB;0.7.0.0")
+        MI.Option_("Info_Version", "0.7.0.0;MediaInfoDLL_Example_MSVB;0.7.0.0")
         '-[ I N F O ]---------------------------------------------------------------------
-        Handle = MI.Open(source)
+        MI.Open(source)
 
         If (GetTextTracks Is Nothing) Then
             GetTextTracks = New List(Of MediaInfoTextTrack)
@@ -390,12 +387,11 @@ Public Module mediainfotools
     ''' </summary>
     Function GetSubtitleTracks(ByVal source As String) As List(Of MediaInfoSubtitleTrack)
         GetSubtitleTracks = Nothing
-        Dim Handle As IntPtr
         '-[ M E D I A I N F O ]---------------------------------------------------------------------
         Dim MI As New MediaInfo
-        Dim Ver As String = MI.Option_("Info_Version", "0.7.0.0;MediaInfoDLL_Example_MSVB;0.7.0.0")
+        MI.Option_("Info_Version", "0.7.0.0;MediaInfoDLL_Example_MSVB;0.7.0.0")
         '-[ I N F O ]---------------------------------------------------------------------
-        Handle = MI.Open(source)
+        MI.Open(source)
 
         If (GetSubtitleTracks Is Nothing) Then
             GetSubtitleTracks = New List(Of MediaInfoSubtitleTrack)
