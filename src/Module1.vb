@@ -329,15 +329,15 @@ Public Class ShellCommande
     ''' </summary>
     Public Sub run()
 
-        If TypeOf out_form Is Label Then outputBlock = CType(out_form, Label) : outputBlock.Text = ""
-        If TypeOf out_form Is ToolStripStatusLabel Then outputBlock = CType(out_form, ToolStripStatusLabel) : outputBlock.Text = ""
-        If TypeOf info_form Is ToolStripStatusLabel Then infoBlock = CType(info_form, ToolStripStatusLabel) : infoBlock.Text = ""
-        If TypeOf out_form Is ToolStripProgressBar Then outputBlock = CType(out_form, ToolStripProgressBar) : outputBlock.value = 0 : outputBlock.maximum = 100
-        If TypeOf out_form Is ProgressBar Then outputBlock = CType(out_form, ProgressBar) : outputBlock.value = 0 : outputBlock.maximum = 100
-        If TypeOf out_form Is RichTextBox Then outputBlock = CType(out_form, RichTextBox)
+        If TypeOf out_form Is Label Then outputBlock = out_form : outputBlock.Text = ""
+        If TypeOf out_form Is ToolStripStatusLabel Then outputBlock = out_form : outputBlock.Text = ""
+        If TypeOf info_form Is ToolStripStatusLabel Then infoBlock = info_form : infoBlock.Text = ""
+        If TypeOf out_form Is ToolStripProgressBar Then outputBlock = out_form : outputBlock.value = 0 : outputBlock.maximum = 100
+        If TypeOf out_form Is ProgressBar Then outputBlock = out_form : outputBlock.value = 0 : outputBlock.maximum = 100
+        If TypeOf out_form Is RichTextBox Then outputBlock = out_form
         If trace_form IsNot Nothing Then
-            If TypeOf trace_form Is RichTextBox Then traceblock = CType(trace_form, RichTextBox)
-            If TypeOf trace_form Is Label Then traceblock = CType(trace_form, Label)
+            If TypeOf trace_form Is RichTextBox Then traceblock = trace_form
+            If TypeOf trace_form Is Label Then traceblock = trace_form
         End If
         ' Reset so a stop request left over from a previous run does not end this one.
         keythreadexit = False
