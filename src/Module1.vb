@@ -317,7 +317,7 @@ Public Class ShellCommande
     Private Shared traceblock
     Private Shared infoBlock
     Private t As Threading.Thread
-    Private debut As Double
+    Private duree As Double
     Private fin As Date
     Private pourcent As Double
     Private endthread As Boolean = False
@@ -540,17 +540,17 @@ Public Class ShellCommande
                 If InStr(s, "Duration:") Then
 
                     ' Takes the 10 characters after "Duration: ", for example "00:01:30.5", and
-                    ' parses them as a time. debut then holds the total length in seconds, here
+                    ' parses them as a time. duree then holds the total length in seconds, here
                     ' 90.5.
                     fin = CType(Mid(s, InStr(s, "Duration:") + 10, 10), Date)
-                    debut = fin.Second + fin.Minute * 60 + fin.Hour * 60 * 60
-                    debut += fin.Millisecond / 1000
+                    duree = fin.Second + fin.Minute * 60 + fin.Hour * 60 * 60
+                    duree += fin.Millisecond / 1000
 
                 End If
 
 
                 ' Splitting "frame= 100 fps=25 q=28.0 size= 512kB time=00:00:45.25 bitrate=..." on
-                ' "word=" puts the time at index 5. With debut 90.5 this gives 0.5, shown as
+                ' "word=" puts the time at index 5. With duree 90.5 this gives 0.5, shown as
                 ' "[50.00%]". The text is capped at 100%, pourcent is not.
                 If Regex.IsMatch(s, "^frame=") Then
 
@@ -559,8 +559,8 @@ Public Class ShellCommande
                     Dim temps() As String = test2(5).Split(":"c)
                     Dim tempsactuel As Double = Val(temps(0)) * 60 * 60 + Val(temps(1)) * 60 + Val(temps(2))
                     Try
-                        t += " " + "[" + IIf(tempsactuel / debut > 1, Format(1, "0.00%"), Format(tempsactuel / debut, "0.00%")).ToString() + "]"
-                        pourcent = tempsactuel / debut
+                        t += " " + "[" + IIf(tempsactuel / duree > 1, Format(1, "0.00%"), Format(tempsactuel / duree, "0.00%")).ToString() + "]"
+                        pourcent = tempsactuel / duree
                     Catch ex As Exception
 
                     End Try
@@ -575,8 +575,8 @@ Public Class ShellCommande
                     Dim temps() As String = test2(2).Split(":"c)
                     Dim tempsactuel As Double = Val(temps(0)) * 60 * 60 + Val(temps(1)) * 60 + Val(temps(2))
                     Try
-                        t += " " + "[" + IIf(tempsactuel / debut > 1, Format(1, "0.00%"), Format(tempsactuel / debut, "0.00%")).ToString() + "]"
-                        pourcent = tempsactuel / debut
+                        t += " " + "[" + IIf(tempsactuel / duree > 1, Format(1, "0.00%"), Format(tempsactuel / duree, "0.00%")).ToString() + "]"
+                        pourcent = tempsactuel / duree
                     Catch ex As Exception
 
                     End Try
