@@ -493,11 +493,11 @@ Public Class ShellCommande
             Case typeofexec.mp4box
                 'Document90 / 100(90 %)
                 If Regex.IsMatch(s, "([0-9]{1,3})/([0-9]{1,3})") Then
-                    Dim regextest2 As New Regex("([0-9]{1,3})/([0-9]{1,3})")
-                    Dim test2() As String = regextest2.Split(s)
+                    Dim separateur As New Regex("([0-9]{1,3})/([0-9]{1,3})")
+                    Dim morceaux() As String = separateur.Split(s)
                     ' Split keeps the captured groups, so "Document90/100(90 %)" gives "90" at
                     ' index 1, read as 0.9 whatever the second number is.
-                    pourcent = Val(test2(1)) / 100
+                    pourcent = Val(morceaux(1)) / 100
                 End If
 
             Case typeofexec.youtubedl
@@ -505,14 +505,14 @@ Public Class ShellCommande
                 ' The text after "Destination:" names the output file. It is shown in infoBlock,
                 ' and an existing file by that name is deleted first.
                 If Regex.IsMatch(s, "Destination:") Then
-                    Dim regextest2 As New Regex("Destination:")
-                    Dim test2() As String = regextest2.Split(s)
-                    If test2.Count > 0 Then
-                        t = test2(1)
-                        infoBlock.text = test2(1)
+                    Dim separateur As New Regex("Destination:")
+                    Dim morceaux() As String = separateur.Split(s)
+                    If morceaux.Count > 0 Then
+                        t = morceaux(1)
+                        infoBlock.text = morceaux(1)
                         Application.DoEvents()
                         Try
-                            If File.Exists(test2(1)) Then File.Delete(test2(1))
+                            If File.Exists(morceaux(1)) Then File.Delete(morceaux(1))
                         Catch ex As Exception
                             wtrace(ex)
                         End Try
@@ -521,10 +521,10 @@ Public Class ShellCommande
                 ElseIf Regex.IsMatch(s, "\[download\]") Then
                     ' "[download]  45.3% of ..." gives "45" at index 1, so 0.45. The dot in the
                     ' pattern matches any character.
-                    Dim regextest2 As New Regex("([0-9]{1,3}).([0-9]{1,3})")
-                    Dim test2() As String = regextest2.Split(s)
+                    Dim separateur As New Regex("([0-9]{1,3}).([0-9]{1,3})")
+                    Dim morceaux() As String = separateur.Split(s)
                     Try
-                        pourcent = Val(test2(1)) / 100
+                        pourcent = Val(morceaux(1)) / 100
                     Catch ex As Exception
                         wtrace(ex)
                     End Try
@@ -554,9 +554,9 @@ Public Class ShellCommande
                 ' "[50.00%]". The text is capped at 100%, pourcent is not.
                 If Regex.IsMatch(s, "^frame=") Then
 
-                    Dim regextest2 As New Regex("[a-zA-Z]{1,8}=")
-                    Dim test2() As String = regextest2.Split(s)
-                    Dim temps() As String = test2(5).Split(":"c)
+                    Dim separateur As New Regex("[a-zA-Z]{1,8}=")
+                    Dim morceaux() As String = separateur.Split(s)
+                    Dim temps() As String = morceaux(5).Split(":"c)
                     Dim tempsactuel As Double = Val(temps(0)) * 60 * 60 + Val(temps(1)) * 60 + Val(temps(2))
                     Try
                         t += " " + "[" + IIf(tempsactuel / duree > 1, Format(1, "0.00%"), Format(tempsactuel / duree, "0.00%")).ToString() + "]"
@@ -570,9 +570,9 @@ Public Class ShellCommande
                 ' In a line beginning "size=", the time is at index 2 of the split.
                 If Regex.IsMatch(s, "^size=") Then
 
-                    Dim regextest2 As New Regex("[a-zA-Z]{1,8}=")
-                    Dim test2() As String = regextest2.Split(s)
-                    Dim temps() As String = test2(2).Split(":"c)
+                    Dim separateur As New Regex("[a-zA-Z]{1,8}=")
+                    Dim morceaux() As String = separateur.Split(s)
+                    Dim temps() As String = morceaux(2).Split(":"c)
                     Dim tempsactuel As Double = Val(temps(0)) * 60 * 60 + Val(temps(1)) * 60 + Val(temps(2))
                     Try
                         t += " " + "[" + IIf(tempsactuel / duree > 1, Format(1, "0.00%"), Format(tempsactuel / duree, "0.00%")).ToString() + "]"
